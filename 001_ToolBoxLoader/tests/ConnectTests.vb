@@ -1,5 +1,3 @@
-Imports VisualStudio
-
 ' Drives the add-in as the host does, with the in-memory DTE of stubs/VisualStudio as the host.
 Public Class ConnectTests
     Implements IDisposable

@@ -106,7 +106,8 @@ public class SqlServer
     // Replies go as tabular result packets of at most 4096 bytes, the size a client starts with.
     static void Send(Stream stream, byte[] reply)
     {
-        for (int at = 0, id = 1; at == 0 || at < reply.Length; id++)
+        int at = 0, id = 1;
+        do
         {
             int n = Math.Min(4088, reply.Length - at);
             var packet = new byte[n + 8];
@@ -114,12 +115,11 @@ public class SqlServer
             packet[1] = (byte) (at + n == reply.Length ? 1 : 0);
             packet[2] = (byte) ((n + 8) >> 8);
             packet[3] = (byte) (n + 8);
-            packet[6] = (byte) id;
+            packet[6] = (byte) id++;
             Array.Copy(reply, at, packet, 8, n);
             stream.Write(packet, 0, packet.Length);
             at += n;
-            if (n == 0) break;
-        }
+        } while (at < reply.Length);
     }
 
     // The default collation, which clients use for VARCHAR: Latin1 (LCID 0x409), sort 52 (code page 1252).

@@ -1,6 +1,5 @@
 ' Stands in for Visual Studio: the DTE members that the ToolBoxLoader add-in calls, held in memory.
 ' Stand hands each call on an EnvDTE interface to the plain object behind it, member by member name.
-Imports System.Reflection
 
 Public Class Stand
     Inherits DispatchProxy
