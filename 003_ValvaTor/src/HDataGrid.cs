@@ -66,7 +66,7 @@ namespace ValvaTor {
 					SqlCommand command = new SqlCommand(commandText, conn);
 					// Create and Add Parameter
 					SqlParameter parameter = new SqlParameter("@p1", SqlDbType.VarChar);
-					parameter.Value = parentDataGrid.DataKeys[parentDataGrid.SelectedIndex];
+					parameter.Value = parentDataGrid.SelectedIndex < 0 ? (object) DBNull.Value : parentDataGrid.DataKeys[parentDataGrid.SelectedIndex];
 					command.Parameters.Add(parameter);
 					// Create DataAdapter
 					SqlDataAdapter adapter = new SqlDataAdapter();
@@ -94,7 +94,7 @@ namespace ValvaTor {
 					this.Page.Trace.Warn("Relation", DataRelation);
 					this.Page.Trace.Warn("Index", parentDataGrid.SelectedIndex.ToString());
 
-					DataView childView = parentView[parentDataGrid.SelectedIndex].CreateChildView(DataRelation);
+					DataView childView = parentDataGrid.SelectedIndex < 0 ? parentView.Table.ChildRelations[DataRelation].ChildTable.Clone().DefaultView : parentView[parentDataGrid.SelectedIndex].CreateChildView(DataRelation);
 
 					// Set Data Source
 					this.DataSource = childView;

@@ -54,9 +54,13 @@ public class HDataGridTests
         {
             customers.DataSource = source;
             customers.DataBind();
-            customers.SelectedIndex = 1;
+            customers.SelectedIndex = -1;
             orders.DataSource = null;
             orders.DataRelation = "CustomerOrders";
+            orders.DataBind();
+            Assert.Empty(ShownOrderIDs());
+            customers.SelectedIndex = 1;
+            orders.DataSource = null;
             orders.DataBind();
             Assert.Equal(new[] { "13", "14" }, ShownOrderIDs());
         }
@@ -78,6 +82,10 @@ public class HDataGridTests
         orders.DataBind();
         Assert.Equal(new[] { "13", "14" }, ShownOrderIDs());
         Assert.Equal("Cable", orders.Items[0].Cells[1].Text);
+        customers.SelectedIndex = -1;
+        orders.DataSource = null;
+        orders.DataBind();
+        Assert.Empty(ShownOrderIDs());
     }
 
     [Fact]
