@@ -62,7 +62,7 @@ Partial Public Class frmToolBoxLoader
 
     Sub GetFiles(ByVal dir As DirectoryInfo)
         Cursor.Current = Cursors.WaitCursor
-        Dim aryFiles() As String
+        Dim aryFiles() As String = {}
         Dim item As Object
         Dim fi As FileInfo
         Dim sTabName, sFile As String
