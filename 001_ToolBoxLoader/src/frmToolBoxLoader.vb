@@ -292,7 +292,7 @@ Partial Public Class frmToolBoxLoader
     Private Sub cmdLoad_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdLoad.Click
         lblStatus.Text = "Loading Code Now"
         LoadSnippetsForSelectedTabs()
-        lblStatus.Text = "Done"
+        If lblStatus.Text = "Loading Code Now" Then lblStatus.Text = "Done"
     End Sub
 
     Private Sub cmdClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdClose.Click

@@ -88,6 +88,9 @@ Public Class ConnectTests
         Assert.Equal({"DataCode", "GeneralSeminar", "Loops"}, tabs.Select(Function(t) t.Name).OrderBy(Function(n) n))
         Assert.Equal({"Loops1: text of Loops"}, tabs.Single(Function(t) t.Name = "Loops").Items)
         Assert.Equal("Done", form.Controls("lblStatus").Text)
+        IO.File.WriteAllText(IO.Path.Combine(folder, "snippets", "Loops.xml"), "<x><ToolBoxItem name=""Loops1"">")
+        CType(form.Controls("cmdLoad"), Button).PerformClick()
+        Assert.StartsWith("An error occurred in loading toolbox", form.Controls("lblStatus").Text)
     End Sub
 
     <Fact>
