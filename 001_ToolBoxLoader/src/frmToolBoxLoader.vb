@@ -66,14 +66,14 @@ Partial Public Class frmToolBoxLoader
         Dim item As Object
         Dim fi As FileInfo
         Dim sTabName, sFile As String
-        Dim I, X As Integer
+        Dim iGeneralSeminar, iExtension As Integer
         Dim iCount As Integer = 0
-        Dim i3 As Integer
+        Dim iDataCode As Integer
         Dim iIndex As Integer = 0
         ' Layout starts the first column at x=64, y=120, with each row 20 pixels lower.
-        Dim i1 As Integer = 64
-        Dim i2 As Integer = 120
-        Dim i4 As Integer = 20
+        Dim iLeft As Integer = 64
+        Dim iTop As Integer = 120
+        Dim iRowHeight As Integer = 20
         Dim mycheck As CheckBox
         Dim fsiItems As FileSystemInfo()
         fsiItems = dir.GetFileSystemInfos()
@@ -85,8 +85,8 @@ Partial Public Class frmToolBoxLoader
                     sTabName = fi.Name
                     ' The match is case-sensitive and can occur anywhere in the name. A name
                     ' starting with ".xml" gives 0 and is skipped.
-                    X = sTabName.IndexOf(".xml")
-                    If X > 0 Then
+                    iExtension = sTabName.IndexOf(".xml")
+                    If iExtension > 0 Then
                         ReDim Preserve aryFiles(iIndex)
                         aryFiles(iIndex) = sTabName
                         iCount = iCount + 1
@@ -112,12 +112,12 @@ Partial Public Class frmToolBoxLoader
                     ' example, the 16th box sits at (234, 120). Boxes beyond 60 keep running down
                     ' the fourth column.
                     If (iCount = 15 Or iCount = 30 Or iCount = 45) Then
-                        i1 = i1 + 170
-                        i2 = 120
+                        iLeft = iLeft + 170
+                        iTop = 120
                     End If
-                    X = sTabName.IndexOf(".xml")
-                    If X > 0 Then
-                        sFile = sTabName.Substring(0, X)
+                    iExtension = sTabName.IndexOf(".xml")
+                    If iExtension > 0 Then
+                        sFile = sTabName.Substring(0, iExtension)
                         iCount = iCount + 1
                         ' The "CodeSnippet" prefix is how LoadSnippetsForSelectedTabs finds these
                         ' checkboxes. Tag keeps the full file name for loading.
@@ -126,18 +126,18 @@ Partial Public Class frmToolBoxLoader
                         mycheck.Tag = sTabName
                         mycheck.Size = New Size(150, 24)
                         mycheck.ForeColor = Color.Red
-                        I = InStr(sTabName, "GeneralSeminar")
-                        i3 = InStr(sTabName, "DataCode")
+                        iGeneralSeminar = InStr(sTabName, "GeneralSeminar")
+                        iDataCode = InStr(sTabName, "DataCode")
                         ' Files whose names contain these words are always loaded: checked, and
                         ' disabled so they cannot be unchecked.
-                        If (I <> 0 Or i3 <> 0) Then
+                        If (iGeneralSeminar <> 0 Or iDataCode <> 0) Then
                             mycheck.Checked = True
                             mycheck.Enabled = False
                         Else
                             mycheck.Checked = False
                         End If
-                        mycheck.Location = New Point(i1, i2)
-                        i2 = i2 + i4
+                        mycheck.Location = New Point(iLeft, iTop)
+                        iTop = iTop + iRowHeight
                         Me.Controls.Add(mycheck)
                     End If
                 End If
@@ -175,12 +175,12 @@ Partial Public Class frmToolBoxLoader
         Dim item As Object
         Dim fi As FileInfo
         Dim sTabName, sFile As String
-        Dim I, X As Integer
+        Dim iGeneralSeminar, iExtension As Integer
         Dim iCount As Integer = 0
-        Dim i3 As Integer
-        Dim i1 As Integer = 64
-        Dim i2 As Integer = 120
-        Dim i4 As Integer = 20
+        Dim iDataCode As Integer
+        Dim iLeft As Integer = 64
+        Dim iTop As Integer = 120
+        Dim iRowHeight As Integer = 20
         Dim mycheck As CheckBox
         Dim fsiItems As FileSystemInfo()
         fsiItems = dir.GetFileSystemInfos()
@@ -191,13 +191,13 @@ Partial Public Class frmToolBoxLoader
                     cmdLoad.Visible = True
                     fi = CType(item, FileInfo)
                     sTabName = fi.Name
-                    X = sTabName.IndexOf(".xml")
+                    iExtension = sTabName.IndexOf(".xml")
                     If iCount = 15 Then
-                        i1 = i1 + 160
-                        i2 = 120
+                        iLeft = iLeft + 160
+                        iTop = 120
                     End If
-                    If X > 0 Then
-                        sFile = sTabName.Substring(0, X)
+                    If iExtension > 0 Then
+                        sFile = sTabName.Substring(0, iExtension)
                         mycheck = New CheckBox
                         iCount = iCount + 1
                         mycheck.Name = ("CodeSnippet" & iCount)
@@ -205,16 +205,16 @@ Partial Public Class frmToolBoxLoader
                         mycheck.Tag = sTabName
                         mycheck.Size = New Size(134, 24)
                         mycheck.ForeColor = Color.Red
-                        I = InStr("GeneralSeminar", sTabName)
-                        i3 = InStr("DataCode", sTabName)
-                        If (I <> 0 Or i3 <> 0) Then
+                        iGeneralSeminar = InStr("GeneralSeminar", sTabName)
+                        iDataCode = InStr("DataCode", sTabName)
+                        If (iGeneralSeminar <> 0 Or iDataCode <> 0) Then
                             mycheck.Checked = True
                             mycheck.Enabled = False
                         Else
                             mycheck.Checked = False
                         End If
-                        mycheck.Location = New Point(i1, i2)
-                        i2 = i2 + i4
+                        mycheck.Location = New Point(iLeft, iTop)
+                        iTop = iTop + iRowHeight
                         Me.Controls.Add(mycheck)
                     End If
                 End If
