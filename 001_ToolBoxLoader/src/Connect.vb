@@ -64,7 +64,6 @@ Public Class Connect
         ' Commands are registered only in the UI setup connect mode. In every other mode the
         ' add-in just keeps the DTE and AddIn references.
         If connectMode = Extensibility.ext_ConnectMode.ext_cm_UISetup Then
-            Dim commsAddin As AddIn = CType(addInInst, AddIn)
             Dim command As EnvDTE.Command
 
             Try
@@ -73,7 +72,7 @@ Public Class Connect
                 ' that exact string, so renaming the class, namespace or command means
                 ' changing both checks. Supported and Enabled are distinct bit flags, so
                 ' adding them is the same as combining them with Or.
-                command = applicationObject.Commands.AddNamedCommand(commsAddin, "ToolBoxLoader", "ToolBoxLoader", "Executes the command for ToolBoxLoader", True, 59, Nothing, vsCommandStatus.vsCommandStatusSupported + vsCommandStatus.vsCommandStatusEnabled)
+                command = applicationObject.Commands.AddNamedCommand(addInInstance, "ToolBoxLoader", "ToolBoxLoader", "Executes the command for ToolBoxLoader", True, 59, Nothing, vsCommandStatus.vsCommandStatusSupported + vsCommandStatus.vsCommandStatusEnabled)
                 ' The control goes in position 1 of the Tools menu. Any exception from
                 ' registering or placing the command is swallowed, so the add-in still
                 ' connects, just without the menu entry.

@@ -232,7 +232,6 @@ Partial Public Class frmToolBoxLoader
         Dim nodeList As XmlNodeList
         Dim node As XmlNode
         Dim index As Short
-        Dim shortIndex As Short
 
         Try
             sFileName = sPath + "\" + sFileName
@@ -241,8 +240,7 @@ Partial Public Class frmToolBoxLoader
             If index > 0 Then
                 ' InStr is 1-based, so index - 1 is the 0-based start of ".xml". For example,
                 ' "Loops.xml" gives 6, then Substring(0, 5) gives "Loops".
-                shortIndex = index - 1
-                sTabName = sTabName.Substring(0, shortIndex)
+                sTabName = sTabName.Substring(0, index - 1)
             End If
 
             ' Every ToolBoxItem element at any depth becomes an item. Its first attribute is the
